@@ -141,7 +141,7 @@ Public Class frmSTL_SvcWeb
 
             Dim NomArch As String = ""
 
-            If EsArch_Chk(Pth, NomArch) Then
+            If EsArch_Chk(Gen.Pth_Obt(QrySt), NomArch) Then
                 Arch_Pro(context, NomArch)
             Else
                 For Each Cmd As String In Pth.Split("/"c)
@@ -179,6 +179,8 @@ Public Class frmSTL_SvcWeb
 
     Private Sub Arch_Pro(ByRef Context As Net.HttpListenerContext, ByVal NomArch As String)
         Dim file As FileInfo = New FileInfo(NomArch)
+
+        Context.Response.StatusCode = 200
 
         Select Case file.Extension
             Case ".ico"
@@ -227,7 +229,6 @@ Public Class frmSTL_SvcWeb
                 End Using
         End Select
 
-        Context.Response.StatusCode = 200
         Context.Response.OutputStream.Close()
     End Sub
 
@@ -291,11 +292,11 @@ Public Class frmSTL_SvcWeb
 
                 Context.Response.AddHeader("Content-disposition", "attachment; filename=" & fInfo.Name)
 
+                Context.Response.StatusCode = 200
+
                 Using oStream As FileStream = New FileStream(NomArch, FileMode.Open)
                     oStream.CopyTo(Context.Response.OutputStream)
                 End Using
-
-                Context.Response.StatusCode = 200
 
                 Context.Response.OutputStream.Close()
             Catch ex As Exception
@@ -346,7 +347,7 @@ Public Class frmSTL_SvcWeb
         rsp.AppendLine("        </tr>")
 
         rsp.AppendLine(" <td colspan='2'>")
-        rsp.AppendFormat("<input name='chkEsAutoIni' type='checkbox' id='chkEsAutoIni' value='{0}'>Auto iniciar</input>", IIf(_CFG.EsAutoIni, "checked", ""))
+        rsp.AppendFormat("<input name='chkEsAutoIni' type='checkbox' id='chkEsAutoIni' {0}>Auto iniciar</input>", IIf(_CFG.EsAutoIni, "checked", ""))
         rsp.AppendLine(" </td>")
 
         rsp.AppendLine("        <tr>")
@@ -612,9 +613,9 @@ Public Class frmSTL_SvcWeb
 
     Private Function EsArch_Chk(ByVal Pth As String, ByRef NomArch As String) As Boolean
         Dim NomArchCht As String
-        Dim PthArch As String = Web.HttpUtility.UrlDecode(Pth.Replace("/", "\"))
+        Dim PthArch As String = Web.HttpUtility.UrlDecode(Pth.Replace("/"c, Path.DirectorySeparatorChar))
 
-        If PthArch.IndexOf("\") = 0 Then
+        If PthArch.IndexOf(Path.DirectorySeparatorChar) = 0 Then
             PthArch = PthArch.Substring(1)
         End If
 
@@ -633,8 +634,8 @@ Public Class frmSTL_SvcWeb
         Try
             Dim dats() As Byte = Encoding.Default.GetBytes(CStr(EsOk))
 
-            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.StatusCode = 200
+            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.OutputStream.Close()
         Catch ex As Exception
             Console.WriteLine(ex.Message)
@@ -648,8 +649,8 @@ Public Class frmSTL_SvcWeb
         Try
             Dim dats() As Byte = Encoding.Default.GetBytes(CStr(Rsp))
 
-            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.StatusCode = 200
+            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.OutputStream.Close()
         Catch ex As Exception
             Console.WriteLine(ex.Message)
@@ -663,8 +664,8 @@ Public Class frmSTL_SvcWeb
         Try
             Dim dats() As Byte = Encoding.Default.GetBytes(Txt)
 
-            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.StatusCode = 200
+            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.OutputStream.Close()
         Catch ex As Exception
             Console.WriteLine(ex.Message)
@@ -678,8 +679,8 @@ Public Class frmSTL_SvcWeb
         Try
             Dim dats() As Byte = BytArr
 
-            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.StatusCode = 200
+            context.Response.OutputStream.Write(dats, 0, dats.Length)
             context.Response.OutputStream.Close()
         Catch ex As Exception
             Console.WriteLine(ex.Message)
