@@ -1,0 +1,5 @@
+Public Module Glb
+    Public Enum wenTipTbjSnl_Enum
+        NtfStl
+    End Enum
+End Module
