@@ -48,6 +48,8 @@ Public Class frmSTL_SvcWeb
     End Sub
 
     Private Sub Form_SvcWeb_Load(sender As Object, e As EventArgs) Handles Me.Load
+        If RecreatingHandle Then Return ' Mono raises Load again when ShowInTaskbar recreates the window
+
         Try
             CFG_Crg()
 
@@ -783,9 +785,9 @@ Public Class frmSTL_SvcWeb
     Private Sub WinMin()
         Tray_Set()
 
-        Me.WindowState = FormWindowState.Minimized
-
         Me.ShowInTaskbar = False
+
+        Me.WindowState = FormWindowState.Minimized
     End Sub
 
     Private Sub WinRst()
