@@ -55,19 +55,19 @@ Public Class VentanaTests
         Dim Frm As frmSTL_SvcWeb = Frm_Abr()
 
         Ejec(Sub()
-                      Frm.txtPrto.Text = "7777"
-                      Frm.chkEsAutoIni.Checked = True
-                      Frm.toolGrdCfg.PerformClick()
-                  End Sub)
+                 Frm.txtPrto.Text = "7777"
+                 Frm.chkEsAutoIni.Checked = True
+                 Frm.toolGrdCfg.PerformClick()
+             End Sub)
         Assert.Equal("Configuración guardada", Frm.lblStMsg.Text)
         Dim CFG As Cfg = New Cfg().Dz(NomArchCFG)
         Assert.Equal("7777", CFG.PrtoSvcW)
         Assert.True(CFG.EsAutoIni)
 
         Ejec(Sub()
-                      Frm.txtPrto.Text = "7778"
-                      GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Frm.txtPrto, {EventArgs.Empty})
-                  End Sub)
+                 Frm.txtPrto.Text = "7778"
+                 GetType(Control).GetMethod("OnValidated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Frm.txtPrto, {EventArgs.Empty})
+             End Sub)
         Assert.Equal("7778", New Cfg().Dz(NomArchCFG).PrtoSvcW)
 
         Ejec(Sub() Frm.txtPrto.Text = "")
