@@ -621,9 +621,9 @@ Public Class frmSTL_SvcWeb
             PthArch = PthArch.Substring(1)
         End If
 
-        NomArchCht = Path.Combine(_SvcWPth, PthArch)
+        NomArchCht = Path.GetFullPath(Path.Combine(_SvcWPth, PthArch))
 
-        If File.Exists(NomArchCht) Then
+        If NomArchCht.StartsWith(_SvcWPth + Path.DirectorySeparatorChar) AndAlso File.Exists(NomArchCht) Then
             NomArch = NomArchCht
 
             Return True

@@ -49,6 +49,12 @@ Public Class HttpTests
         Using Img As New Bitmap(New IO.MemoryStream(Cli.DownloadData(_Url & "/Base/Dalrenix%20Informatica%20Logo%20300x85.png")))
             Assert.Equal(300, Img.Width)
         End Using
+
+        ' A path that leaves the program's folder names no file of it: here /stsobt answers.
+        Dim PthDir As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
+        IO.Directory.CreateDirectory(PthDir)
+        IO.File.WriteAllText(IO.Path.Combine(PthDir, "stsobt"), "fuera")
+        Assert.Equal("True", Obt("/" & Uri.EscapeDataString(PthDir) & "/stsobt"))
     End Sub
 
     <Fact>
