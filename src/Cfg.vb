@@ -13,7 +13,7 @@ Public Class Cfg
     Public Function Dz(ByVal NomArch As String) As Cfg
         If Not IO.File.Exists(NomArch) Then Return Me
 
-        Using Fs As New IO.FileStream(NomArch, IO.FileMode.Open)
+        Using Fs As New IO.FileStream(NomArch, IO.FileMode.Open, IO.FileAccess.Read)
             Return CType(New XmlSerializer(GetType(Cfg)).Deserialize(Fs), Cfg)
         End Using
     End Function

@@ -222,11 +222,11 @@ Public Class frmSTL_SvcWeb
 
                 Context.Response.AddHeader("Content-disposition", "attachment; filename=" & NomArch)
 
-                Using oStream As FileStream = New FileStream(NomArch, FileMode.Open)
+                Using oStream As FileStream = New FileStream(NomArch, FileMode.Open, FileAccess.Read)
                     CopyStream(oStream, Context.Response.OutputStream)
                 End Using
             Case Else
-                Using oStream As FileStream = New FileStream(NomArch, FileMode.Open)
+                Using oStream As FileStream = New FileStream(NomArch, FileMode.Open, FileAccess.Read)
                     oStream.CopyTo(Context.Response.OutputStream)
                 End Using
         End Select
@@ -296,7 +296,7 @@ Public Class frmSTL_SvcWeb
 
                 Context.Response.StatusCode = 200
 
-                Using oStream As FileStream = New FileStream(NomArch, FileMode.Open)
+                Using oStream As FileStream = New FileStream(NomArch, FileMode.Open, FileAccess.Read)
                     oStream.CopyTo(Context.Response.OutputStream)
                 End Using
 

@@ -44,7 +44,12 @@ Public Class HttpTests
 
     <Fact>
     Public Sub ArchivosDeLaCarpeta_SeSirven()
-        Assert.Equal(IO.File.ReadAllText(IO.Path.Combine(DirPrg, "Base", "Base.css")), Obt("/Base/Base.css"))
+        Dim NomArchCss As String = IO.Path.Combine(DirPrg, "Base", "Base.css")
+
+        ' Open in another program (read only), the file is still served.
+        Using Abierto As IO.FileStream = IO.File.Open(NomArchCss, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            Assert.Equal(IO.File.ReadAllText(NomArchCss), Obt("/Base/Base.css"))
+        End Using
 
         Using Img As New Bitmap(New IO.MemoryStream(Cli.DownloadData(_Url & "/Base/Dalrenix%20Informatica%20Logo%20300x85.png")))
             Assert.Equal(300, Img.Width)
@@ -81,7 +86,8 @@ Public Class HttpTests
         Dim NomArch As String = IO.Path.GetTempFileName
 
         IO.File.WriteAllText(NomArch, "contenido")
-        Using WC As Net.WebClient = Cli()
+        ' Open in another program (read only), the file is still downloaded.
+        Using Abierto As IO.FileStream = IO.File.Open(NomArch, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read), WC As Net.WebClient = Cli()
             Assert.Equal("contenido", WC.DownloadString(_Url & "/archobt?Arch=" & NomArch))
             Assert.Equal("attachment; filename=" & IO.Path.GetFileName(NomArch), WC.ResponseHeaders("Content-disposition"))
         End Using
