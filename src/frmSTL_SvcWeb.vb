@@ -77,6 +77,8 @@ Public Class frmSTL_SvcWeb
     End Sub
 
     Private Sub IniSvcW_Click(sender As Object, e As EventArgs) Handles toolIniSvcW.Click, mnuIniSvcW.Click, ctxIniSvcW.Click
+        Me.ValidateChildren()
+
         WebSvc_Ini()
     End Sub
 

@@ -46,6 +46,15 @@ Public Class VentanaTests
         Assert.Equal("True", Sts(Prto))
         Ejec(AddressOf Frm.ctxDetSvcW.PerformClick)
         Assert.Null(Sts(Prto))
+
+        ' The port just typed, still in the box, is the one the service starts on.
+        Dim PrtoNvo As String = PrtoLbr()
+        Ejec(Sub()
+                 Frm.txtPrto.Text = PrtoNvo
+                 Frm.toolIniSvcW.PerformClick()
+             End Sub)
+        Assert.Equal("True", Sts(PrtoNvo))
+        Ejec(AddressOf Frm.toolDetSvcW.PerformClick)
         Ejec(AddressOf Frm.Dispose)
     End Sub
 
