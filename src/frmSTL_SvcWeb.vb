@@ -569,7 +569,7 @@ Public Class frmSTL_SvcWeb
             rsp.AppendLine("<td>")
             rsp.AppendLine("<td>")
 
-            Lnk = String.Format("<a href='{0}/list?Dir={1}'>{2}</a>", Cmd, SubDir, My.Computer.FileSystem.GetName(SubDir))
+            Lnk = String.Format("<a href='{0}/list?Dir={1}'>{2}</a>", Cmd, Web.HttpUtility.UrlEncode(SubDir), My.Computer.FileSystem.GetName(SubDir))
 
             rsp.AppendLine(Lnk)
             rsp.AppendLine("</td>")
@@ -580,7 +580,7 @@ Public Class frmSTL_SvcWeb
             rsp.AppendLine("<td>")
             rsp.AppendLine("&nbsp;")
             rsp.AppendLine("</td>")
-            rsp.AppendFormat("<td align='center'><a href='{0}/list?Dir={1}' class='btn btn-primary'></a></td>{2}", Cmd, SubDir, vbCrLf)
+            rsp.AppendFormat("<td align='center'><a href='{0}/list?Dir={1}' class='btn btn-primary'></a></td>{2}", Cmd, Web.HttpUtility.UrlEncode(SubDir), vbCrLf)
 
             rsp.AppendLine("  </td>")
             rsp.AppendLine("</tr>")
@@ -596,7 +596,7 @@ Public Class frmSTL_SvcWeb
             rsp.AppendFormat("<img src='{0}/Base/Document.png' alt='archivo' height='16px' width='16px' />", Cmd)
             rsp.AppendLine("<td>")
 
-            rsp.AppendFormat("<td><a href='{0}/archobt?Arch={1}'>{2}</a></td>{3}", Cmd, Path.Combine(PthDir, Web.HttpUtility.UrlEncode(NomArch)), NomArch, vbCrLf)
+            rsp.AppendFormat("<td><a href='{0}/archobt?Arch={1}'>{2}</a></td>{3}", Cmd, Web.HttpUtility.UrlEncode(Path.Combine(PthDir, NomArch)), NomArch, vbCrLf)
 
             rsp.AppendFormat("<td class='der'>{1}</td>{0}", vbCrLf, UsuFts.CreationTime)
             rsp.AppendFormat("<td class='der'>{1}</td>{0}", vbCrLf, TamArch_Edt(UsuFts.Length))

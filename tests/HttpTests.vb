@@ -64,19 +64,19 @@ Public Class HttpTests
 
     <Fact>
     Public Sub List_MuestraCarpetasYArchivos_ConFiltro()
-        Dim PthDir As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
+        Dim PthDir As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString, "R&D")
 
         IO.Directory.CreateDirectory(IO.Path.Combine(PthDir, "Sub"))
         IO.File.WriteAllText(IO.Path.Combine(PthDir, "a.txt"), "hola")
         IO.File.WriteAllText(IO.Path.Combine(PthDir, "b.log"), "")
 
-        Dim Rsp As String = Obt("/list?Dir=" & PthDir)
-        Assert.Contains(String.Format("<a href='{0}/list?Dir={1}/Sub'>Sub</a>", _Url, PthDir), Rsp)
-        Assert.Contains(String.Format("<a href='{0}/archobt?Arch={1}/a.txt'>a.txt</a>", _Url, PthDir), Rsp)
+        Dim Rsp As String = Obt("/list?Dir=" & Web.HttpUtility.UrlEncode(PthDir))
+        Assert.Contains(String.Format("<a href='{0}/list?Dir={1}'>Sub</a>", _Url, Web.HttpUtility.UrlEncode(PthDir & "/Sub")), Rsp)
+        Assert.Contains(String.Format("<a href='{0}/archobt?Arch={1}'>a.txt</a>", _Url, Web.HttpUtility.UrlEncode(PthDir & "/a.txt")), Rsp)
         Assert.Contains("4 Bytes", Rsp)
         Assert.Contains("b.log", Rsp)
 
-        Rsp = Obt("/list?Dir=" & PthDir & "&Flt=*.txt")
+        Rsp = Obt("/list?Dir=" & Web.HttpUtility.UrlEncode(PthDir) & "&Flt=*.txt")
         Assert.Contains("a.txt", Rsp)
         Assert.DoesNotContain("b.log", Rsp)
     End Sub
