@@ -323,8 +323,8 @@ Public Class frmSTL_SvcWeb
 
         rsp.AppendLine("<head>")
         rsp.AppendLine("<title>Ventora - Consulta de Precios</title>")
-        rsp.AppendFormat("<link rel='stylesheet' type='text/css' href='{0}/Base/Base.css'>", Pfj)
-        rsp.AppendFormat("<link rel='icon' type='image/png' href='{0}/Base/Dalrenix.png'>", Pfj)
+        rsp.AppendFormat("<link rel='stylesheet' type='text/css' href='{0}Base/Base.css'>", Pfj)
+        rsp.AppendFormat("<link rel='icon' type='image/png' href='{0}Base/Dalrenix.png'>", Pfj)
         rsp.AppendLine("</head>")
 
         rsp.AppendLine("<body class='cont'>")
@@ -771,7 +771,7 @@ Public Class frmSTL_SvcWeb
             Case 1073741824 To 1099511627776
                 Return String.Format("{0:#,###.0} Gb", TamBytes / (1024 ^ 3))
             Case Else
-                Return String.Format("{0:#,###} Bytes")
+                Return String.Format("{0:#,###} Bytes", TamBytes)
         End Select
     End Function
 
