@@ -25,10 +25,6 @@ Public Module Gen
         Return PmtDic
     End Function
 
-    Public Function DerDe(ByVal Txt As String, ByVal Crt As Char) As String
-        Return Txt.Substring(Txt.LastIndexOf(Crt) + 1)
-    End Function
-
     Public Function LocalHostIPs_Obt() As List(Of Net.IPAddress)
         Return (From Nic In Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
                 From Uni In Nic.GetIPProperties.UnicastAddresses

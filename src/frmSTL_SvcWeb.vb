@@ -534,9 +534,7 @@ Public Class frmSTL_SvcWeb
         Dim Cmd As String
         Dim rsp As New StringBuilder
         Dim HstCmp As String
-        Dim txtPth As String
 
-        txtPth = PthDir
         HstCmp = context.Request.Headers.GetValues("Host")(0)
 
         If Not String.IsNullOrEmpty(HstCmp) Then
@@ -553,14 +551,14 @@ Public Class frmSTL_SvcWeb
         rsp.AppendLine("</head>")
         rsp.AppendLine("  <body>")
         rsp.AppendLine("    <div class='content'>")
-        rsp.AppendFormat("<h4><a href='{2}' class='btn btn-info'><span class='glyphicon glyphicon-home'></span></a> Contenido de {0}</h4>{1}", txtPth, vbCrLf, Cmd)
+        rsp.AppendFormat("<h4><a href='{2}' class='btn btn-info'><span class='glyphicon glyphicon-home'></span></a> Contenido de {0}</h4>{1}", PthDir, vbCrLf, Cmd)
         rsp.AppendLine("<table class='table table-striped'>")
 
         rsp.AppendLine("<tr>")
         rsp.AppendLine("<th>&nbsp;</th><th>Nombre</th><th>Fecha</th><th>Tamaño</th><th>&nbsp;</th>")
         rsp.AppendLine("</tr>")
 
-        For Each SubDir As String In My.Computer.FileSystem.GetDirectories(txtPth)
+        For Each SubDir As String In My.Computer.FileSystem.GetDirectories(PthDir)
             Dim Lnk As String
 
             rsp.AppendLine("<tr>")
@@ -586,10 +584,9 @@ Public Class frmSTL_SvcWeb
             rsp.AppendLine("</tr>")
         Next
 
-        For Each WildCard As String In My.Computer.FileSystem.GetFiles(txtPth, FileIO.SearchOption.SearchTopLevelOnly, WildCards)
-            Dim Ext As String = Gen.DerDe(WildCard, "."c).ToLower
-            Dim NomArch As String = My.Computer.FileSystem.GetName(WildCard)
-            Dim UsuFts As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(WildCard)
+        For Each PthArch As String In My.Computer.FileSystem.GetFiles(PthDir, FileIO.SearchOption.SearchTopLevelOnly, WildCards)
+            Dim NomArch As String = My.Computer.FileSystem.GetName(PthArch)
+            Dim fInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(PthArch)
 
             rsp.AppendLine("<tr>")
             rsp.AppendLine("<td>")
@@ -598,8 +595,8 @@ Public Class frmSTL_SvcWeb
 
             rsp.AppendFormat("<td><a href='{0}/archobt?Arch={1}'>{2}</a></td>{3}", Cmd, Web.HttpUtility.UrlEncode(Path.Combine(PthDir, NomArch)), NomArch, vbCrLf)
 
-            rsp.AppendFormat("<td class='der'>{1}</td>{0}", vbCrLf, UsuFts.CreationTime)
-            rsp.AppendFormat("<td class='der'>{1}</td>{0}", vbCrLf, TamArch_Edt(UsuFts.Length))
+            rsp.AppendFormat("<td class='der'>{1}</td>{0}", vbCrLf, fInfo.CreationTime)
+            rsp.AppendFormat("<td class='der'>{1}</td>{0}", vbCrLf, TamArch_Edt(fInfo.Length))
 
             rsp.AppendLine("<td>&nbsp;</td>")
 
