@@ -104,7 +104,6 @@ Public Class frmSTL_SvcWeb
 
     Private Sub _ws_RequestReceived(sender As Object, context As System.Net.HttpListenerContext) Handles _ws.RequestReceived
         Dim SalirLoop As Boolean = False
-        Dim Ok As Boolean = False
         Dim PmtDic As New Dictionary(Of String, String)
         Dim Pth As String
         Dim QryStr As String = ""
@@ -678,10 +677,8 @@ Public Class frmSTL_SvcWeb
 
     Private Sub RspHTTP_Escr(ByRef context As Net.HttpListenerContext, ByVal BytArr() As Byte)
         Try
-            Dim dats() As Byte = BytArr
-
             context.Response.StatusCode = 200
-            context.Response.OutputStream.Write(dats, 0, dats.Length)
+            context.Response.OutputStream.Write(BytArr, 0, BytArr.Length)
             context.Response.OutputStream.Close()
         Catch ex As Exception
             Console.WriteLine(ex.Message)
