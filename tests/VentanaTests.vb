@@ -13,7 +13,7 @@ Public Class VentanaTests
         Using Prc As Process = Process.Start(New ProcessStartInfo("mono", IO.Path.Combine(DirPrg, "Dalrenix.exe")) With {.UseShellExecute = False})
             Dim Rsp As String = Nothing
 
-            For Int As Integer = 1 To 60
+            For Intento As Integer = 1 To 60
                 Threading.Thread.Sleep(500)
                 Rsp = Sts(Prto)
                 If Rsp IsNot Nothing Then Exit For
